@@ -965,7 +965,7 @@ L1:
         mult(1) = 1
         antMult = 1
 
-        For nPos = 2 To tamHex - 1
+        For nPos = 2 To tamHex
             mult(nPos) = antMult * 16
             antMult = antMult * 16
         Next nPos
