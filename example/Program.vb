@@ -11,7 +11,8 @@ Module Program
         Console.WriteLine("CR_fCalcDgCPF: " & biblioteca.CR_fCalcDgCPF(args(0)))
         Console.WriteLine("CR_FormataCPF: " & biblioteca.CR_FormataCPF(args(0)))
         Console.WriteLine("CR_fExtenso: " & biblioteca.CR_fExtenso(CDbl(args(1)), "Reais", "Real"))
-        Console.WriteLine("CR_fIsDate: " & biblioteca.CR_fIsDate(args(2)))
-        Console.WriteLine("CR_fFormatData: " & biblioteca.CR_fFormatData(args(2), 4))
+        Dim dataValida As Boolean = biblioteca.CR_fIsDate(args(2))
+        Console.WriteLine("CR_fIsDate: " & dataValida)
+        If dataValida Then Console.WriteLine("CR_fFormatData: " & biblioteca.CR_fFormatData(args(2), 4))
     End Sub
 End Module
