@@ -142,7 +142,7 @@ L0:
     End Function
 
     Public Function CR_fIsTime(ByVal pHora As String) As Boolean
-        On Error Resume Next
+        On Error GoTo L0
 
         Dim hr As Short
         Dim min As Short
@@ -157,6 +157,7 @@ L0:
         If hr > 23 Then Return horaValida
         If min > 59 Then Return horaValida
         horaValida = True
+L0:
         Return horaValida
     End Function
 
@@ -192,13 +193,13 @@ L0:
         Dim ultimoDia As Short
 
         If pAno = 0 And pMes = 2 Then Return -1 'retorna valor que seja DATE inválido
-        If pMes < 0 Or pMes > 12 Then Return -1 'retorna valor que seja DATE inválido
+        If pMes < 1 Or pMes > 12 Then Return -1 'retorna valor que seja DATE inválido
 
         Select Case pMes
             Case 1
                 ultimoDia = 31
             Case 2
-                If pMes = 2 And pAno Mod 4 = 0 Then
+                If pMes = 2 And pAno Mod 4 = 0 And (pAno Mod 100 <> 0 Or pAno Mod 400 = 0) Then
                     ultimoDia = 29
                 Else
                     ultimoDia = 28
@@ -475,7 +476,7 @@ L2:
                 vlrFracao = ""
             Else
                 If pValor.GetType.Name = "InternalField" Then
-                    If IsDBNull(pValor.Value) Then Exit Function
+                    If IsDBNull(pValor.Value) Then Return "0"
                     If IsNothing(pValor) Then Exit Function
                     pValorSt = CStr(pValor.Value)
                 Else
@@ -671,16 +672,17 @@ L2:
     End Function
 
     Public Function CR_FormataCPF(ByVal cpf As String) As String
-        If String.IsNullOrEmpty(cpf.Trim) Then Return cpf
+        If String.IsNullOrWhiteSpace(cpf) Then Return cpf
         Return Convert.ToUInt64(cpf).ToString("000\.000\.000\-00")
     End Function
 
     Public Function CR_FormataCEP(ByVal cep As String) As String
-        If String.IsNullOrEmpty(cep.Trim) Then Return cep
+        If String.IsNullOrWhiteSpace(cep) Then Return cep
         Return Convert.ToUInt64(cep).ToString("00000-000")
     End Function
 
     Public Function CR_fCalcDgPIS(ByVal pPIS As String) As Boolean
+        If Len6(pPIS) < 11 Then Return False
         Dim peso As Short = 2
         Dim produto As Short
         Dim soma As Short = 0

@@ -126,6 +126,7 @@ Public Class CRBibliotecaTests
         Assert.Equal("0", biblioteca.CR_fDesformatVlr(""))
         Assert.Equal("0", biblioteca.CR_fDesformatVlr(Nothing))
         Assert.Equal("9876.5", biblioteca.CR_fDesformatVlr(New InternalField(DataTypeEnum.adVarChar, "9.876,5")))
+        Assert.Equal("0", biblioteca.CR_fDesformatVlr(New InternalField(DataTypeEnum.adNumeric, DBNull.Value)))
     End Sub
 
     <Fact>
@@ -170,6 +171,7 @@ Public Class CRBibliotecaTests
     Public Sub CalcDgPIS()
         Assert.True(biblioteca.CR_fCalcDgPIS("12056412545"))
         Assert.False(biblioteca.CR_fCalcDgPIS("12056412547"))
+        Assert.False(biblioteca.CR_fCalcDgPIS(""))
     End Sub
 
     <Fact>
