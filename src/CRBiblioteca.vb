@@ -232,11 +232,11 @@ L0:
     Public Function CR_fCheckTexto(ByVal pTexto As String) As String
         On Error Resume Next
         Dim x As Short
-        Dim Texto As Short = Len6(pTexto)
+        Dim tamanho As Short = Len6(pTexto)
         Dim texto_str As String = ""
         Dim letra As String = ""
-        If Texto > 0 Then
-            For x = 1 To Texto
+        If tamanho > 0 Then
+            For x = 1 To tamanho
                 letra = Mid(pTexto, x, 1)
                 If letra = "'" Then
                     texto_str = texto_str & letra & "'"
@@ -265,8 +265,8 @@ L0:
     Public Function CR_fFormataValor(ByVal pValor As Object) As String
         Dim valor As String = "0"
         Dim vlrOK As String = ""
-        Dim posNumFrac As Short
-        Dim posoutraFrac As Short
+        Dim posVirgula As Short
+        Dim posPonto As Short
         Dim x As Short
         Dim letra As String = ""
         Dim centavos As String = ""
@@ -293,26 +293,26 @@ L0:
         End If
 
         vlrOK = ""
-        posNumFrac = InStr(sinalValor, ",")
-        posoutraFrac = InStr(sinalValor, ".")
+        posVirgula = InStr(sinalValor, ",")
+        posPonto = InStr(sinalValor, ".")
 
-        If posNumFrac < posoutraFrac Then
-            If posoutraFrac = 1 Then
+        If posVirgula < posPonto Then
+            If posPonto = 1 Then
                 vlrOK = "0," & Mid(sinalValor, 2)
             Else
-                centavos = "," & Mid(sinalValor, posoutraFrac + 1)
-                For x = 1 To (posoutraFrac - 1)
+                centavos = "," & Mid(sinalValor, posPonto + 1)
+                For x = 1 To (posPonto - 1)
                     letra = Mid(sinalValor, x, 1)
                     If letra <> "," Then vlrOK = vlrOK & letra
                 Next x
                 vlrOK = vlrOK & centavos
             End If
-        ElseIf posNumFrac > posoutraFrac Then
-            If posNumFrac = 1 Then
+        ElseIf posVirgula > posPonto Then
+            If posVirgula = 1 Then
                 vlrOK = "0," & Mid(sinalValor, 2)
             Else
-                centavos = "," & Mid(sinalValor, posNumFrac + 1)
-                For x = 1 To (posNumFrac - 1)
+                centavos = "," & Mid(sinalValor, posVirgula + 1)
+                For x = 1 To (posVirgula - 1)
                     letra = Mid(sinalValor, x, 1)
                     If letra <> "." Then vlrOK = vlrOK & letra
                 Next x
@@ -460,7 +460,6 @@ L2:
     Public Function CR_fDesformatVlr(ByVal pValor As Object) As String
         On Error GoTo L1
         Dim valFinal As String
-        Dim vlrTam As String = ""
         Dim vlrFracao As String = ""
         Dim x As Short
         Dim y As Short
@@ -486,19 +485,18 @@ L2:
                     valFinal = "0"
                     vlrFracao = ""
                 Else
-                    vlrTam = pValorSt
-                    x = InStr(vlrTam, ",")
+                    x = InStr(pValorSt, ",")
                     If x = 0 Then
                         'nao existe fração
-                        x = Len6(vlrTam)
+                        x = Len6(pValorSt)
                     Else
-                        vlrFracao = "." + Right(vlrTam, Len6(vlrTam) - x)
-                        y = Len6(vlrTam) - x + 1
-                        x = Len6(vlrTam) - y
+                        vlrFracao = "." + Right(pValorSt, Len6(pValorSt) - x)
+                        y = Len6(pValorSt) - x + 1
+                        x = Len6(pValorSt) - y
                     End If
                     valFinal = ""
                     For y = 1 To x
-                        letra = Mid(vlrTam, y, 1)
+                        letra = Mid(pValorSt, y, 1)
                         If letra <> "." Then
                             valFinal = valFinal & letra
                         End If
@@ -561,43 +559,43 @@ L1:
 
     End Function
 
-    Public Function CR_fArredondaCalculo(ByVal p3 As Short, ByVal p2 As Double, ByVal p1 As Short) As Double
+    Public Function CR_fArredondaCalculo(ByVal pFator As Short, ByVal pValor As Double, ByVal pModo As Short) As Double
         'obsoleto
         On Error GoTo L2
         Dim vlrArredondado As Double = 0
 
-        If p2 = 0 Then Return vlrArredondado
+        If pValor = 0 Then Return vlrArredondado
 
-        Select Case p1
+        Select Case pModo
             Case 1
-                vlrArredondado = Fix(p2)
-                Dim fracao As Double = p2 - vlrArredondado
+                vlrArredondado = Fix(pValor)
+                Dim fracao As Double = pValor - vlrArredondado
                 If fracao = 0 Then
                     Return vlrArredondado
                 Else
                     vlrArredondado += 1
                 End If
             Case 2
-                vlrArredondado = Fix(p2)
+                vlrArredondado = Fix(pValor)
             Case 3
-                vlrArredondado = Format6(p2, "fixed")
+                vlrArredondado = Format6(pValor, "fixed")
             Case 4
-                vlrArredondado = CR_fTrunca(p2, 2)
-                Dim numInteiro As Double = Fix(vlrArredondado / p3) * p3
+                vlrArredondado = CR_fTrunca(pValor, 2)
+                Dim numInteiro As Double = Fix(vlrArredondado / pFator) * pFator
 
                 If vlrArredondado = numInteiro Then
                     vlrArredondado = 0
                 Else
-                    vlrArredondado = p3 - CR_fTrunca(Format6(vlrArredondado - numInteiro, "fixed"), 2)
+                    vlrArredondado = pFator - CR_fTrunca(Format6(vlrArredondado - numInteiro, "fixed"), 2)
                 End If
             Case 5
-                vlrArredondado = CR_fTrunca(p2, p3)
+                vlrArredondado = CR_fTrunca(pValor, pFator)
             Case Else
         End Select
 L1:
         Return vlrArredondado
 L2:
-        vlrArredondado = p2
+        vlrArredondado = pValor
         Resume L1
     End Function
 
@@ -722,7 +720,7 @@ L2:
         Dim param As String = Trim(pTexto)
         Dim newTextoOK As String = ""
         Dim newLetra As String = ""
-        Dim newTexto As String = ""
+        Dim letra As String = ""
 
         tamanho = Len6(param)
 
@@ -730,11 +728,11 @@ L2:
 
         For pos = 1 To tamanho
             If pMaiusculas Then
-                newTexto = UCase(Mid(param, pos, 1))
+                letra = UCase(Mid(param, pos, 1))
             Else
-                newTexto = Mid(param, pos, 1)
+                letra = Mid(param, pos, 1)
             End If
-            Select Case newTexto
+            Select Case letra
                 Case "á", "à", "ä", "ã", "â"
                     newLetra = "a"
                 Case "Á", "À", "Ä", "Ã", "Â"
@@ -764,7 +762,7 @@ L2:
                 Case "Ú", "Ü", "Ù", "Û"
                     newLetra = "U"
                 Case Else
-                    newLetra = newTexto
+                    newLetra = letra
             End Select
             newTextoOK = newTextoOK + newLetra
             DoEvents6()
@@ -828,26 +826,26 @@ L2:
         Dim unid() As String = Nothing
         Dim dez() As String = Nothing
         Dim cent() As String = Nothing
-        Dim Qtd1() As String = Nothing
-        Dim qtd2() As String = Nothing
-        Dim resto As String = ""
+        Dim qtdSingular() As String = Nothing
+        Dim qtdPlural() As String = Nothing
+        Dim extenso As String = ""
         Valor = Abs6(Valor)
-        If Valor = 0 Then Return resto
+        If Valor = 0 Then Return extenso
         unid = New String() {Nothing, "Um", "Dois", "Três", "Quatro", "Cinco", "Seis", "Sete", "Oito", "Nove", "Dez", "Onze", "Doze", "Treze", "Quatorze", "Quinze", "Dezesseis", "Dezessete", "Dezoito", "Dezenove"}
         dez = New String() {Nothing, Nothing, "Vinte", "Trinta", "Quarenta", "Cinqüenta", "Sessenta", "Setenta", "Oitenta", "Noventa"}
         cent = New String() {Nothing, "Cento", "Duzentos", "Trezentos", "Quatrocentos", "Quinhentos", "Seiscentos", "Setecentos", "Oitocentos", "Novecentos"}
-        Qtd1 = New String() {Nothing, " Mil", " Milhão", " Bilhão", " Trilhão", " Quatrilhão"} 'singular
-        qtd2 = New String() {Nothing, " Mil", " Milhões", " Bilhões", " Trilhões", " Quatrilhões"} 'plural
+        qtdSingular = New String() {Nothing, " Mil", " Milhão", " Bilhão", " Trilhão", " Quatrilhão"}
+        qtdPlural = New String() {Nothing, " Mil", " Milhões", " Bilhões", " Trilhões", " Quatrilhões"}
         valorFmt = Left(Format6(Valor, String6(18, "0") & ".000"), 18)
         i = 1
         Do
             n = CShort(Val(Mid(valorFmt, i, 3)))
             If n <> 0 Then
                 If n = 1 Then
-                    r = "Um" + Qtd1((18 - i) \ 3)
+                    r = "Um" + qtdSingular((18 - i) \ 3)
                 Else
                     If n = 100 Then
-                        r = "Cem" + qtd2((18 - i) \ 3)
+                        r = "Cem" + qtdPlural((18 - i) \ 3)
                     Else
                         r = cent(n \ 100)
                         n = n Mod 100
@@ -864,51 +862,51 @@ L2:
                             End If
                             r += unid(n)
                         End If
-                        r += qtd2((18 - i) \ 3)
+                        r += qtdPlural((18 - i) \ 3)
                     End If
                 End If
                 If r <> Nothing Then
-                    If resto <> Nothing Then
+                    If extenso <> Nothing Then
                         n = CShort(Val(Mid(valorFmt, i, 3)))
                         If i = 16 And (n < 100 Or n Mod 100 = 0) Then
-                            resto += " e "
+                            extenso += " e "
                         Else
-                            resto += ", "
+                            extenso += ", "
                         End If
                     End If
-                    resto += r
+                    extenso += r
                 End If
             End If
             i += 3
         Loop Until i > 18
-        If resto <> Nothing Then
-            If Negativo Then resto = "Menos " + resto
+        If extenso <> Nothing Then
+            If Negativo Then extenso = "Menos " + extenso
             If Int(Valor) = 1 Then
-                resto = resto + " " + MoedaSingular
+                extenso = extenso + " " + MoedaSingular
             Else
-                resto = resto + " " + MoedaPlural
+                extenso = extenso + " " + MoedaPlural
             End If
         End If
         n = CShort(Int((Valor - Int(Valor)) * 100.0 + 0.1))
         If n <> 0 Then
             r = CR_fExtenso(n, "Centavos", "Centavo")
-            If resto <> Nothing Then resto += " e "
-            resto += r
+            If extenso <> Nothing Then extenso += " e "
+            extenso += r
         End If
 L0:
-        Return resto
+        Return extenso
 
 L1:
-        resto = ""
+        extenso = ""
         Resume L0
 
     End Function
 
     Public Function CR_f77CheckRegSettings() As Boolean
         'certifica se as definições regionais são compatíveis
-        Dim data_str As DateTime = Today
+        Dim hoje As DateTime = Today
 
-        If Len6(CStr(data_str)) < 10 Then 'codeNumber: 1010
+        If Len6(CStr(hoje)) < 10 Then 'codeNumber: 1010
             Err.Raise(1010, "Lib:CheckRegSettings", "", "HUMANUS")
             Exit Function
         End If
