@@ -199,7 +199,7 @@ L0:
             Case 1
                 ultimoDia = 31
             Case 2
-                If pMes = 2 And pAno Mod 4 = 0 And (pAno Mod 100 <> 0 Or pAno Mod 400 = 0) Then
+                If pAno Mod 4 = 0 And (pAno Mod 100 <> 0 Or pAno Mod 400 = 0) Then
                     ultimoDia = 29
                 Else
                     ultimoDia = 28
@@ -324,7 +324,6 @@ L0:
 
         valor = vlrOK
 
-L0:
         Return valor
 
     End Function
@@ -401,7 +400,6 @@ L0:
                     newData = "'" & Format6(pData, string_Mascara) & "'"
             End Select
         End If
-L2:
         Return newData
     End Function
 
@@ -1012,19 +1010,19 @@ L1:
             Case "0", "1", "2", "3", "4", "5", "6", "7", "8", "9"
                 Return CType(Hex, Short)
             Case "A"
-                Return CType(10, Short)
+                Return 10
             Case "B"
-                Return CType(11, Short)
+                Return 11
             Case "C"
-                Return CType(12, Short)
+                Return 12
             Case "D"
-                Return CType(13, Short)
+                Return 13
             Case "E"
-                Return CType(14, Short)
+                Return 14
             Case "F"
-                Return CType(15, Short)
+                Return 15
         End Select
-        Return CType(-1, Short)
+        Return -1
     End Function
 
     Public Function CR_f77ValidaChaveAtivacao(ByVal pRzSocial As String, ByVal pVersao As Short, ByVal pChave As Integer) As Boolean
@@ -1084,14 +1082,14 @@ L1:
 
         Pwd11 = Left(pSenha1, 1)
         Pwd1 = ""
-        For x = 3 To ((71 - CInt(Asc(Pwd11))) * 2) + 1 Step 2
+        For x = 3 To ((71 - Asc(Pwd11)) * 2) + 1 Step 2
             Pwd1 = Pwd1 + Mid$(pSenha1, x, 1)
         Next
         DoEvents6()
 
         Pwd22 = Left(pSenha2, 1)
         Pwd2 = ""
-        For x = 3 To ((71 - CInt(Asc(Pwd22))) * 2) + 1 Step 2
+        For x = 3 To ((71 - Asc(Pwd22)) * 2) + 1 Step 2
             Pwd2 = Pwd2 + Mid$(pSenha2, x, 1)
         Next
         DoEvents6()
@@ -1100,16 +1098,16 @@ L1:
         Return senhasIguais
     End Function
 
-    Public Shared Function GetTextBoxValue(ByVal [field] As VB6MaskEdBox) As Object
-        If String.IsNullOrEmpty([field].Mask) Then Return [field].Text
-        Return [field].ClipText
+    Public Shared Function GetTextBoxValue(ByVal field As VB6MaskEdBox) As Object
+        If String.IsNullOrEmpty(field.Mask) Then Return field.Text
+        Return field.ClipText
     End Function
 
-    Public Shared Function GetDBValue(ByVal [field] As Field) As Object
-        Dim valor As Object = [field]?.Value
+    Public Shared Function GetDBValue(ByVal field As Field) As Object
+        Dim valor As Object = field?.Value
 
         If IsDBNull(valor) Then
-            Select Case [field]?.Type
+            Select Case field?.Type
                 Case DataTypeEnum.adVarChar
                     Return ""
                 Case DataTypeEnum.adInteger, DataTypeEnum.adSmallInt, DataTypeEnum.adNumeric
